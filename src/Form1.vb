@@ -72,7 +72,7 @@ Friend Class Form1
                     MediaString = CMDArr(iCount).Remove(0, 7)
                 ElseIf CMDArr(iCount).ToLower.StartsWith("/help") Or CMDArr(iCount).ToLower.StartsWith("-help") Then
                     DisplayHelp()
-                    Exit For
+                    Exit Sub
                 Else
                     MsgBox("Error: " & CMDArr(iCount), MsgBoxStyle.Critical, "Command Line Error")
                     DisplayHelp()
