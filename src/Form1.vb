@@ -53,6 +53,10 @@ Friend Class Form1
         If CMDArr.Length > 1 Then
 
             For iCount = 1 To CMDArr.Length - 1
+                ' Two spaces in a row, or a trailing one, leave a slot empty; it is skipped.
+                If CMDArr(iCount) = "" Then
+                    Continue For
+                End If
 
                 ' Switches are matched case-insensitively by prefix; the value keeps its case, and
                 ' a repeated switch overwrites the earlier value.
@@ -76,6 +80,7 @@ Friend Class Form1
                 Else
                     MsgBox("Error: " & CMDArr(iCount), MsgBoxStyle.Critical, "Command Line Error")
                     DisplayHelp()
+                    Exit Sub
                 End If
 
             Next
@@ -83,6 +88,7 @@ Friend Class Form1
         Else
             MsgBox("Error: No Commands", MsgBoxStyle.Critical, "Command Line Error")
             DisplayHelp()
+            Exit Sub
         End If
 
         ' In list mode the name, data and media switches are ignored.

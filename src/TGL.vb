@@ -84,8 +84,7 @@ Public Class TGL
             'Write unicode strings
             binStreamer.Write(lngSData)
             For strChar = 1 To lngSData
-                binStreamer.Write(CByte(Asc(StrAllInfo.Chars(strChar - 1))))
-                binStreamer.Write(CByte(&H0))
+                binStreamer.Write(CUShort(AscW(StrAllInfo.Chars(strChar - 1))))
             Next strChar
             binStreamer.Write(lngSMedia)
             For strChar = 1 To lngSMedia
@@ -200,7 +199,8 @@ WriteError:
             Exit Sub
 ReadError:
             MessageBox.Show("Error in read process.", "File Error")
-            Exit Sub
+            ' End, as for a wrong header, so the callers never write over a file that failed to read.
+            End
         End Sub
         Public Sub AddUpdate(ByVal Name As String, ByVal Data As String, ByVal Media As String)
             Dim i As Integer

@@ -15,6 +15,13 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
+    ''' Waits for the shown message box with this title and presses Return on it, as a user would.
+    ''' </summary>
+    Private Sub Answer(ByVal Title As String)
+        Assert.True(Process.Start("xdotool", "search --sync --onlyvisible --name """ & Title & """ key Return").WaitForExit(30000), "No box: " & Title)
+    End Sub
+
+    ''' <summary>
     ''' Reads a TGL file as the format lays it out, each entry as "name|data|media", taking each
     ''' string from the offset that its entry gives within its block.
     ''' </summary>
@@ -38,8 +45,9 @@ Public Class JobTests
         Run("/tgl:strings.tgl /name:Hello ""/data:Hello World"" ""/media:snd\hello.wav""")
         Assert.Equal({"Hello|Hello World|snd/hello.wav"}, Entries("strings.tgl"))
 
-        ' The same name again, through "-" switches in another case, replaces the entry.
-        Run("-TGL:strings.tgl -Name:Hello -DATA:Again")
+        ' The same name again, through "-" switches in another case, replaces the entry; empty
+        ' arguments leave two spaces in a row and a trailing one on the command line.
+        Run("-TGL:strings.tgl """" -Name:Hello -DATA:Again """"")
         Assert.Equal({"Hello|Again|"}, Entries("strings.tgl"))
     End Sub
 
@@ -57,16 +65,21 @@ Public Class JobTests
 
     <Fact>
     Public Sub AFileThatIsNotATGLFileIsNeverOverwritten()
-        Dim Other As Byte() = Encoding.ASCII.GetBytes("Not a TGL file at all.")
-        File.WriteAllBytes(Path.Combine(Folder, "other.tgl"), Other)
+        Dim Whole As New TGL.TGLFile()
+        Whole.AddUpdate("One", "first", "")
+        Whole.WriteTGL(Path.Combine(Folder, "whole.tgl"))
+        ' The first stops at "Invalid file format.", the second at "Error in read process.".
+        For Each Kept As Byte() In {Encoding.ASCII.GetBytes("Not a TGL file at all."), File.ReadAllBytes(Path.Combine(Folder, "whole.tgl")).Take(40).ToArray()}
+            File.WriteAllBytes(Path.Combine(Folder, "other.tgl"), Kept)
 
-        Dim Program As Process = Start("/tgl:other.tgl /name:Hello /data:World")
-        ' It waits at its "Invalid file format." box, so it is ended here.
-        Dim Exited As Boolean = Program.WaitForExit(5000)
-        If Not Exited Then Program.Kill()
+            Dim Program As Process = Start("/tgl:other.tgl /name:Hello /data:World")
+            Answer("File Error")
+            Dim Exited As Boolean = Program.WaitForExit(5000)
+            If Not Exited Then Program.Kill()
 
-        Assert.False(Exited, "TGLEdit should stop at its message box")
-        Assert.Equal(Other, File.ReadAllBytes(Path.Combine(Folder, "other.tgl")))
+            Assert.True(Exited, "TGLEdit should end after its box")
+            Assert.Equal(Kept, File.ReadAllBytes(Path.Combine(Folder, "other.tgl")))
+        Next
     End Sub
 
     <Fact>
@@ -76,6 +89,14 @@ Public Class JobTests
                 Assert.Contains(Switch, Window.Controls(0).Text)
             Next
         End Using
+
+        ' An unknown switch opens Help after its box, and nothing is written.
+        Dim Program As Process = Start("/tgl:strings.tgl /name:Hello /unknown")
+        Answer("Command Line Error")
+        Dim Exited As Boolean = Program.WaitForExit(5000)
+        If Not Exited Then Program.Kill()
+        Assert.False(Exited, "Help should stay open")
+        Assert.False(File.Exists(Path.Combine(Folder, "strings.tgl")))
     End Sub
 
     <Fact>
@@ -83,14 +104,14 @@ Public Class JobTests
         Dim Written As New TGL.TGLFile()
         Written.AddUpdate("First", "", "")
         Written.AddUpdate("", "Only data", "")
-        Written.AddUpdate("Third", "Data", "media/third.wav")
+        Written.AddUpdate("Third", "Data € Ω", "media/third.wav")
         Written.WriteTGL(Path.Combine(Folder, "a.tgl"))
 
         Dim ReadBack As New TGL.TGLFile()
         ReadBack.ReadTGL(Path.Combine(Folder, "a.tgl"))
         ReadBack.WriteTGL(Path.Combine(Folder, "b.tgl"))
 
-        Assert.Equal({"First||", "|Only data|", "Third|Data|media/third.wav"}, Entries("a.tgl"))
+        Assert.Equal({"First||", "|Only data|", "Third|Data € Ω|media/third.wav"}, Entries("a.tgl"))
         Assert.Equal(File.ReadAllBytes(Path.Combine(Folder, "a.tgl")), File.ReadAllBytes(Path.Combine(Folder, "b.tgl")))
     End Sub
 End Class
