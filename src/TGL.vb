@@ -96,21 +96,21 @@ WriteError:
             MessageBox.Show("Error in write process.", "File Error")
             Exit Sub
         End Sub
-        Public Sub ReadTGL(ByVal OutputFileName As String)
+        Public Sub ReadTGL(ByVal InputFileName As String)
             Dim j As Integer
             Dim i As Object
             Dim strStreamer As FileStream
             Dim binStreamer As BinaryReader
             Dim strChar As Integer
             Dim lngIndOffset() As Integer
-            Dim lngMedOffset() As Integer
             Dim lngDatOffset() As Integer
+            Dim lngMedOffset() As Integer
             Dim maxStrI As Integer
             Dim StrAll As String
             Dim StrAllInfo As String
             Dim strAllMedia As String
             On Error GoTo ReadError
-            strStreamer = New FileStream(OutputFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+            strStreamer = New FileStream(InputFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
             binStreamer = New BinaryReader(strStreamer)
             strChar = binStreamer.ReadInt32()
             If MAGIC_NUMBER <> strChar Then
@@ -135,12 +135,12 @@ WriteError:
                 GoTo ReadError
             End If
             ReDim lngIndOffset(maxStrI)
-            ReDim lngMedOffset(maxStrI)
             ReDim lngDatOffset(maxStrI)
+            ReDim lngMedOffset(maxStrI)
             For i = 0 To maxStrI - 1
                 lngIndOffset(CInt(i)) = binStreamer.ReadInt32()
-                lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
                 lngDatOffset(CInt(i)) = binStreamer.ReadInt32()
+                lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
             Next i
             ' After the loop i equals maxStrI (0 when there are no entries), so each block's total
             ' length goes in the extra last slot and closes the last entry's range.
@@ -160,13 +160,13 @@ WriteError:
                 End If
                 StrAll = StrAll & Chr(strChar)
             Next j
-            lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
+            lngDatOffset(CInt(i)) = binStreamer.ReadInt32()
             ' CLng keeps the doubled count from overflowing Int32 before the size check.
-            If CLng(lngMedOffset(CInt(i))) * 2 > strStreamer.Length - strStreamer.Position Then
+            If CLng(lngDatOffset(CInt(i))) * 2 > strStreamer.Length - strStreamer.Position Then
                 GoTo ReadError
             End If
             StrAllInfo = " "
-            For j = 1 To lngMedOffset(CInt(i))
+            For j = 1 To lngDatOffset(CInt(i))
                 strChar = binStreamer.ReadByte()
                 strChar = CInt(strChar + 256 * binStreamer.ReadByte())
                 If strChar = 0 Then
@@ -174,12 +174,12 @@ WriteError:
                 End If
                 StrAllInfo = StrAllInfo & ChrW(strChar)
             Next j
-            lngDatOffset(CInt(i)) = binStreamer.ReadInt32()
-            If lngDatOffset(CInt(i)) > strStreamer.Length - strStreamer.Position Then
+            lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
+            If lngMedOffset(CInt(i)) > strStreamer.Length - strStreamer.Position Then
                 GoTo ReadError
             End If
             strAllMedia = " "
-            For j = 1 To lngDatOffset(CInt(i))
+            For j = 1 To lngMedOffset(CInt(i))
                 strChar = binStreamer.ReadByte()
                 If strChar = 0 Then
                     strChar = &H1
@@ -194,7 +194,7 @@ WriteError:
             For i = CInt(&H0) To maxStrI - 1
                 ' Names "AB" and "C" give offsets 0 and 3 and a total of 5, so StrAll = " AB" &
                 ' Chr(1) & "C" & Chr(1), and entry 0 is Substring(1, 3 - 0 - 1) = "AB".
-                vStrings(i) = New TGL.TGLString(StrAll.Substring(lngIndOffset(i) + 1, CInt(lngIndOffset(CInt(i + 1)) - lngIndOffset(i) - 1)), StrAllInfo.Substring(lngMedOffset(i) + 1, CInt(lngMedOffset(CInt(i + 1)) - lngMedOffset(i) - 1)), strAllMedia.Substring(lngDatOffset(i) + 1, CInt(lngDatOffset(CInt(i + 1)) - lngDatOffset(i) - 1)))
+                vStrings(i) = New TGL.TGLString(StrAll.Substring(lngIndOffset(i) + 1, CInt(lngIndOffset(CInt(i + 1)) - lngIndOffset(i) - 1)), StrAllInfo.Substring(lngDatOffset(i) + 1, CInt(lngDatOffset(CInt(i + 1)) - lngDatOffset(i) - 1)), strAllMedia.Substring(lngMedOffset(i) + 1, CInt(lngMedOffset(CInt(i + 1)) - lngMedOffset(i) - 1)))
             Next i
             Exit Sub
 ReadError:
