@@ -23,7 +23,7 @@ Friend Class Form1
 			ElseIf CMDChars = """" And inQuotes = False Then
 				inQuotes = True
 			ElseIf inQuotes = True Then
-                CMDArr(argMax) = CMDArr(argMax) & CStr(CMDChars)
+                CMDArr(argMax) = CMDArr(argMax) & CMDChars
 			ElseIf inQuotes = False And CMDChars = " " Then
 				argMax = argMax + 1
 				' The array grows by one slot per unquoted space, copying the earlier arguments
@@ -37,7 +37,7 @@ Friend Class Form1
 					TempArr = Nothing
 				End If
 			Else
-                CMDArr(argMax) = CMDArr(argMax) & CStr(CMDChars)
+                CMDArr(argMax) = CMDArr(argMax) & CMDChars
             End If
 
 

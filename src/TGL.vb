@@ -51,7 +51,7 @@ Public Class TGL
             On Error GoTo WriteError
             strStreamer = New FileStream(OutputFileName, FileMode.Create, FileAccess.Write, FileShare.None)
             binStreamer = New BinaryWriter(strStreamer)
-            binStreamer.Write(CInt(MAGIC_NUMBER))
+            binStreamer.Write(MAGIC_NUMBER)
             binStreamer.Write(MAJOR_VER_NUM)
             binStreamer.Write(MINOR_VER_NUM)
             binStreamer.Write(vStrings.Length)
@@ -98,7 +98,7 @@ WriteError:
         End Sub
         Public Sub ReadTGL(ByVal InputFileName As String)
             Dim j As Integer
-            Dim i As Object
+            Dim i As Integer
             Dim strStreamer As FileStream
             Dim binStreamer As BinaryReader
             Dim strChar As Integer
@@ -138,20 +138,20 @@ WriteError:
             ReDim lngDatOffset(maxStrI)
             ReDim lngMedOffset(maxStrI)
             For i = 0 To maxStrI - 1
-                lngIndOffset(CInt(i)) = binStreamer.ReadInt32()
-                lngDatOffset(CInt(i)) = binStreamer.ReadInt32()
-                lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
+                lngIndOffset(i) = binStreamer.ReadInt32()
+                lngDatOffset(i) = binStreamer.ReadInt32()
+                lngMedOffset(i) = binStreamer.ReadInt32()
             Next i
             ' After the loop i equals maxStrI (0 when there are no entries), so each block's total
             ' length goes in the extra last slot and closes the last entry's range.
-            lngIndOffset(CInt(i)) = binStreamer.ReadInt32()
-            If lngIndOffset(CInt(i)) > strStreamer.Length - strStreamer.Position Then
+            lngIndOffset(i) = binStreamer.ReadInt32()
+            If lngIndOffset(i) > strStreamer.Length - strStreamer.Position Then
                 GoTo ReadError
             End If
             ' The leading space shifts every offset by one, which is why the Substring calls below
             ' add 1.
             StrAll = " "
-            For j = 1 To lngIndOffset(CInt(i))
+            For j = 1 To lngIndOffset(i)
                 strChar = binStreamer.ReadByte()
                 ' Terminating zeros become Chr(1) but are never returned, because each length
                 ' below subtracts 1.
@@ -160,26 +160,26 @@ WriteError:
                 End If
                 StrAll = StrAll & Chr(strChar)
             Next j
-            lngDatOffset(CInt(i)) = binStreamer.ReadInt32()
+            lngDatOffset(i) = binStreamer.ReadInt32()
             ' CLng keeps the doubled count from overflowing Int32 before the size check.
-            If CLng(lngDatOffset(CInt(i))) * 2 > strStreamer.Length - strStreamer.Position Then
+            If CLng(lngDatOffset(i)) * 2 > strStreamer.Length - strStreamer.Position Then
                 GoTo ReadError
             End If
             StrAllInfo = " "
-            For j = 1 To lngDatOffset(CInt(i))
+            For j = 1 To lngDatOffset(i)
                 strChar = binStreamer.ReadByte()
-                strChar = CInt(strChar + 256 * binStreamer.ReadByte())
+                strChar = strChar + 256 * binStreamer.ReadByte()
                 If strChar = 0 Then
                     strChar = &H1
                 End If
                 StrAllInfo = StrAllInfo & ChrW(strChar)
             Next j
-            lngMedOffset(CInt(i)) = binStreamer.ReadInt32()
-            If lngMedOffset(CInt(i)) > strStreamer.Length - strStreamer.Position Then
+            lngMedOffset(i) = binStreamer.ReadInt32()
+            If lngMedOffset(i) > strStreamer.Length - strStreamer.Position Then
                 GoTo ReadError
             End If
             strAllMedia = " "
-            For j = 1 To lngMedOffset(CInt(i))
+            For j = 1 To lngMedOffset(i)
                 strChar = binStreamer.ReadByte()
                 If strChar = 0 Then
                     strChar = &H1
@@ -191,10 +191,10 @@ WriteError:
             strStreamer.Dispose()
             ' With maxStrI = 0 this gives an empty array.
             ReDim vStrings(maxStrI - 1)
-            For i = CInt(&H0) To maxStrI - 1
+            For i = 0 To maxStrI - 1
                 ' Names "AB" and "C" give offsets 0 and 3 and a total of 5, so StrAll = " AB" &
                 ' Chr(1) & "C" & Chr(1), and entry 0 is Substring(1, 3 - 0 - 1) = "AB".
-                vStrings(i) = New TGL.TGLString(StrAll.Substring(lngIndOffset(i) + 1, CInt(lngIndOffset(CInt(i + 1)) - lngIndOffset(i) - 1)), StrAllInfo.Substring(lngDatOffset(i) + 1, CInt(lngDatOffset(CInt(i + 1)) - lngDatOffset(i) - 1)), strAllMedia.Substring(lngMedOffset(i) + 1, CInt(lngMedOffset(CInt(i + 1)) - lngMedOffset(i) - 1)))
+                vStrings(i) = New TGL.TGLString(StrAll.Substring(lngIndOffset(i) + 1, lngIndOffset(i + 1) - lngIndOffset(i) - 1), StrAllInfo.Substring(lngDatOffset(i) + 1, lngDatOffset(i + 1) - lngDatOffset(i) - 1), strAllMedia.Substring(lngMedOffset(i) + 1, lngMedOffset(i + 1) - lngMedOffset(i) - 1))
             Next i
             Exit Sub
 ReadError:
