@@ -1,5 +1,5 @@
 Friend Class Form1
-	Private Sub Form1_Showen(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+	Private Sub Form1_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 		Dim i, iCount As Integer
         ' CommandLine holds the program path as its first token, so option parsing starts at index
         ' 1.
